@@ -27,7 +27,7 @@ Partial Public Class OEUpdtDC_IXVOTIA
     End Function
 
 #Region "D E L E T E"
-    Private Sub cmdDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDel.Click
         TabControl1.SelectedTab = TabPage1
 
         ' Cancelling is only allowed outside add/edit mode.
@@ -124,5 +124,13 @@ Partial Public Class OEUpdtDC_IXVOTIA
         End If
     End Sub
 #End Region
+
+    ''' <summary>Clears the document fields for the next document.</summary>
+    Private Sub InitReco()
+        For Each field As TextBox In {brancode, vochtype, vochno, sinvtype, sinvno}
+            field.Text = ""
+        Next
+        vochdate.Value = Today
+    End Sub
 
 End Class
