@@ -29,6 +29,7 @@ Partial Public Class OEUpdtDC_IXVOTIA
 #Region "D E L E T E"
     Private Sub cmdDel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDel.Click
         TabControl1.SelectedTab = TabPage1
+        misErrors = VariantType.Empty
 
         ' Cancelling is only allowed outside add/edit mode.
         If AddMode = VariantType.Empty Then
@@ -74,8 +75,7 @@ Partial Public Class OEUpdtDC_IXVOTIA
                     mQuery = "Update glmast" & sYearTag & " set "
                     mQuery += "iscancel=1,"
                     mQuery += "cancuser='" & SqlText(sUserId) & "',"
-                    ' hh is a 12-hour hour with no AM/PM, so 14:05 is stored as 02:05.
-                    mQuery += "cancdttm='" & Format(Now, "yyyy/MM/dd hh:mm") & "' "
+                    mQuery += "cancdttm='" & Format(Now, "yyyy/MM/dd HH:mm") & "' "
                     mQuery += "Where vochtype='" & SqlText(vochtype.Text) & "' and vochno='" & SqlText(vochno.Text) & "' and brancode=" & Val(brancode.Text) & " "
                     mErrMessage = DBFunctions.exec_sql(DBFunctions.dsnCompType, DBFunctions.dsnCompStr, mQuery)
                 End If
@@ -84,7 +84,7 @@ Partial Public Class OEUpdtDC_IXVOTIA
                     mQuery = "Update dmmast" & sYearTag & " set "
                     mQuery += "iscancel=1,"
                     mQuery += "cancuser='" & SqlText(sUserId) & "',"
-                    mQuery += "cancdttm='" & Format(Now, "yyyy/MM/dd hh:mm") & "' "
+                    mQuery += "cancdttm='" & Format(Now, "yyyy/MM/dd HH:mm") & "' "
                     mQuery += "Where vochtype='" & SqlText(vochtype.Text) & "' and vochno='" & SqlText(vochno.Text) & "' and brancode=" & Val(brancode.Text) & " "
                     mErrMessage = DBFunctions.exec_sql(DBFunctions.dsnCompType, DBFunctions.dsnCompStr, mQuery)
                 End If
@@ -93,19 +93,20 @@ Partial Public Class OEUpdtDC_IXVOTIA
                 ' sum. Each uncancelled line of the source invoice gets the total dispatched by
                 ' uncancelled lines of this voucher type whose header points at that invoice and
                 ' whose sinvtranno matches its tranno. For example, deliveries of 5 and 2 against
-                ' tranno 3 leave 5 once the 2 is cancelled. If no delivery remains, SUM gives
-                ' NULL.
-                mQuery = "update ictran" & sYearTag & " set qtydsp = ("
-                mQuery += "select sum(a.qtydsp) from ictran" & sYearTag & " a "
-                mQuery += "left join glmast" & sYearTag & " b on b.brancode=a.brancode and b.vochtype=a.vochtype and b.vochno=a.vochno "
-                mQuery += "where (a.iscancel is null or a.iscancel<=0) and a.vochtype='" & SqlText(vochtype.Text) & "' and a.brancode=ictran" & sYearTag & ".brancode "
-                mQuery += "and b.sinvtype=ictran" & sYearTag & ".vochtype and b.sinvno=ictran" & sYearTag & ".vochno "
-                mQuery += "and a.itemcode=ictran" & sYearTag & ".itemcode "
-                mQuery += "and a.sinvtranno=ictran" & sYearTag & ".tranno "
-                mQuery += ") "
-                mQuery += "where (iscancel is null or iscancel<=0) "
-                mQuery += "and vochtype='" & SqlText(sinvtype.Text) & "' and vochno='" & SqlText(sinvno.Text) & "' and brancode=" & Val(brancode.Text) & " "
-                mErrMessage = DBFunctions.exec_sql(DBFunctions.dsnCompType, DBFunctions.dsnCompStr, mQuery)
+                ' tranno 3 leave 5 once the 2 is cancelled, and 0 once both are.
+                If Len(Trim(mErrMessage)) <= 0 Then
+                    mQuery = "update ictran" & sYearTag & " set qtydsp = coalesce(("
+                    mQuery += "select sum(a.qtydsp) from ictran" & sYearTag & " a "
+                    mQuery += "left join glmast" & sYearTag & " b on b.brancode=a.brancode and b.vochtype=a.vochtype and b.vochno=a.vochno "
+                    mQuery += "where (a.iscancel is null or a.iscancel<=0) and a.vochtype='" & SqlText(vochtype.Text) & "' and a.brancode=ictran" & sYearTag & ".brancode "
+                    mQuery += "and b.sinvtype=ictran" & sYearTag & ".vochtype and b.sinvno=ictran" & sYearTag & ".vochno "
+                    mQuery += "and a.itemcode=ictran" & sYearTag & ".itemcode "
+                    mQuery += "and a.sinvtranno=ictran" & sYearTag & ".tranno "
+                    mQuery += "), 0) "
+                    mQuery += "where (iscancel is null or iscancel<=0) "
+                    mQuery += "and vochtype='" & SqlText(sinvtype.Text) & "' and vochno='" & SqlText(sinvno.Text) & "' and brancode=" & Val(brancode.Text) & " "
+                    mErrMessage = DBFunctions.exec_sql(DBFunctions.dsnCompType, DBFunctions.dsnCompStr, mQuery)
+                End If
 
                 If Len(Trim(mErrMessage)) > 0 Then
                     misErrors += 1
