@@ -2,10 +2,6 @@
 Partial Public Class OEUpdtDC_IXVOTIA
     Friend WithEvents cmdDel As System.Windows.Forms.Button
 
-    Public Sub New()
-        InitializeComponent()
-    End Sub
-
     Private Sub InitializeComponent()
         txtMessage = New ToolStripStatusLabel
         TabControl1 = New TabControl With {.Dock = DockStyle.Fill}
@@ -13,7 +9,7 @@ Partial Public Class OEUpdtDC_IXVOTIA
         brancode = New TextBox
         vochtype = New TextBox
         vochno = New TextBox
-        vochdate = New DateTimePicker With {.Format = DateTimePickerFormat.Short}
+        vochdate = New DateTimePicker
         sinvtype = New TextBox
         sinvno = New TextBox
         cmdDel = New Button With {.Text = "Delete", .Location = New Point(120, 200)}
