@@ -93,6 +93,9 @@ Public Class CancelTests
 
     <Fact>
     Public Sub SumsWhatIsStillDispatchedAndStampsTheTime()
+        ' Local time is put at 14:xx, where a 12-hour clock would stamp 02:xx.
+        Environment.SetEnvironmentVariable("TZ", "Etc/GMT" & (Date.UtcNow.Hour - 14).ToString("+0;-0"))
+        TimeZoneInfo.ClearCachedData()
         Dim before As String = Format(Now, "yyyy/MM/dd HH:mm")
         Run(DialogResult.Yes, "1002", OpenDate)
         Assert.Contains(Item("select cancdttm from dmmast26 where vochno='1002'"), {before, Format(Now, "yyyy/MM/dd HH:mm")})
