@@ -40,7 +40,7 @@ Partial Public Class OEUpdtDC_IXVOTIA
             If IsDBNull(mGetDate) Then
             ElseIf Len(Trim(mGetDate)) <= 0 Then
             ElseIf Format(lookdate, sDtQuery) <= Trim(mGetDate) Then
-                Dim Message As Object = MsgBox("Cannot delete transactions in Posted Period", MsgBoxStyle.OkOnly, "WARNING")
+                MsgBox("Cannot delete transactions in Posted Period", MsgBoxStyle.OkOnly, "WARNING")
                 misErrors += 1
             End If
             ' Any counted error stops here, before the confirmation prompt.
@@ -48,8 +48,7 @@ Partial Public Class OEUpdtDC_IXVOTIA
                 Exit Sub
             End If
 
-            Dim message1 As Object = MsgBox("Are You Sure, Cancel this document ?", MsgBoxStyle.YesNo, "Question")
-            If message1 = MsgBoxResult.Yes Then
+            If MsgBox("Are You Sure, Cancel this document ?", MsgBoxStyle.YesNo, "Question") = MsgBoxResult.Yes Then
                 misErrors = VariantType.Empty
                 mErrMessage = ""
 
