@@ -15,7 +15,7 @@ Partial Public Class OEUpdtDC_IXVOTIA
         cmdDel = New Button With {.Text = "Delete", .Location = New Point(120, 200)}
         Dim fields() As Control = {brancode, vochtype, vochno, vochdate, sinvtype, sinvno}
         Dim captions() As String = {"Branch", "Voucher Type", "Voucher No", "Voucher Date", "Invoice Type", "Invoice No"}
-        For i As Integer = 0 To 5
+        For i As Integer = 0 To fields.Length - 1
             fields(i).SetBounds(120, 15 + 30 * i, 150, 20)
             TabPage1.Controls.Add(New Label With {.Text = captions(i), .Location = New Point(12, 18 + 30 * i)})
             TabPage1.Controls.Add(fields(i))
